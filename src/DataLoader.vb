@@ -206,24 +206,11 @@ Public Class DataLoader
         ' StringSplitOptions.None keeps empty entries, so text ending in a line break yields a
         ' trailing empty element. The lastrowisblank flag and the row count depend on that slot
         ' being there.
-        Return input_file.Split(New String() {vbCr, vbCrLf, vbNewLine}, StringSplitOptions.None)
+        Return input_file.Split(New String() {vbCrLf, vbCr, vbNewLine}, StringSplitOptions.None)
     End Function
 
     Class CENI_data
     End Class
-
-    Structure Simple
-        Dim firstrowisheader As Boolean
-        Dim lastrowisblank As Boolean
-        Dim col() As Simple2
-    End Structure
-
-    Structure Simple2
-        Dim name As String
-        Dim type As TdType
-        Dim ismoney As Boolean
-        Dim decimal_m As Integer
-    End Structure
 
     Public myspec As Spec
 
@@ -451,7 +438,7 @@ Public Class DataLoader
 
     End Function
 
-    Private Function removeDollarSign(ceni As String) As String
+    Friend Shared Function removeDollarSign(ceni As String) As String
 
         ' Spaces are removed as well as "$" and ",".
         Dim col_value As String = ceni.Replace("$", "").Replace(" ", "").Replace(",", "")
