@@ -100,6 +100,11 @@ Public Class DataLoader
         Return nselected
     End Function
 
+    ''' <summary>
+    ''' The message of the error that ended the last failed create_fill_table.
+    ''' </summary>
+    Public last_error As String
+
     Public Function create_fill_table(data_source As String, database As String, uid As String, pwd As String, table_name As String, input_file As String) As Integer
         Dim connEDW As TdConnection = Nothing
         Dim cmdEDW As TdCommand = Nothing
@@ -128,7 +133,9 @@ Public Class DataLoader
             Me.create_table(cmdEDW, table_name, myspec)
             upload_recs(cmdEDW, table_name, ecnis, myspec)
         Catch ex2 As Exception
-            nselected = 0
+            ' -1 tells a failure from input with no data rows, and last_error keeps its cause.
+            last_error = ex2.Message
+            nselected = -1
             Return nselected
         Finally
             If Not connEDW Is Nothing Then
@@ -323,7 +330,7 @@ Public Class DataLoader
                     rowarray = ceni.Split(vbTab)
 
                     ' Every data line must split into exactly ncolumns tab-separated fields. The
-                    ' exception is caught below and rethrown with a cell position.
+                    ' exception is caught below and rethrown with its row number.
                     If rowarray.Length <> myspec.ncolumns Then
                         Throw New Exception("Err: nColumns not same as header.")
                     End If
@@ -372,10 +379,12 @@ Public Class DataLoader
                     dt.Rows.Add(dr)
                 End If
             Next
+        Catch ex5 As Exception When ex5.Message = "Err: nColumns not same as header."
+            Throw New Exception(String.Format("Err: nColumns not same as header in row {0} ", (irow + 1).ToString()))
         Catch ex5 As Exception
-            ' The row number irow + 1 is 1-based and counts every split line, including the
-            ' header.
-            Throw New Exception(String.Format("Err: Excel type wrong around Cell [{0},{1}] ", (irow + 1).ToString(), (i - 1).ToString()))
+            ' The row number irow + 1 and the column number i + 1 are 1-based; rows count every
+            ' split line, including the header.
+            Throw New Exception(String.Format("Err: Excel type wrong around Cell [{0},{1}] ", (irow + 1).ToString(), (i + 1).ToString()))
         End Try
 
         ' All rows go to the server in this single Update. Any conversion error above means

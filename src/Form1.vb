@@ -150,13 +150,13 @@ Public Class Form1
         Dim tgt_tb_v = tar_tb + "_" + "v"
         Dim ok As Integer = 0
 
-        ' A result of 0 means failure and a positive result is the record count; a negative result
-        ' matches neither branch, so it changes no counter and shows no message.
+        ' A result of -1 means failure, with its cause in Loader.last_error; any other result is the
+        ' record count.
         ok = Loader.create_fill_table(Form1.data_source, database, uid, Password, tar_tb, input_file)
-        If ok = 0 Then
+        If ok < 0 Then
             number_of_pwd_successes = -1
-            txtEntry5.Text = "Err: Ck Settings. Ck your password. Relogin required. Exit and restart this program."
-        ElseIf ok > 0 Then
+            txtEntry5.Text = "Err: Ck Settings. Ck your password. Relogin required. Exit and restart this program." + Environment.NewLine + Loader.last_error
+        Else
             number_of_pwd_successes += 1
 
             ' Str adds a leading space to positive numbers, so Str(3) gives " 3" and the text
@@ -363,9 +363,11 @@ Public Class Form1
                 End If
             Next
             'ends nrecs loop
+        Catch ex As Exception When ex.Message = "Err: nColumns not same as header."
+            Throw New Exception(String.Format("Err: nColumns not same as header in row {0} ", (j5 + 1).ToString))
         Catch ex As Exception
-            ' The row is reported 1-based (j5 = 2 gives row 3); the column is reported as j6 - 1.
-            Throw New Exception(String.Format("Err: Excel type wrong around Cell [{0},{1}] ", (j5 + 1).ToString(), (j6 - 1).ToString))
+            ' The row and column are reported 1-based (j5 = 2, j6 = 0 give cell [3,1]).
+            Throw New Exception(String.Format("Err: Excel type wrong around Cell [{0},{1}] ", (j5 + 1).ToString(), (j6 + 1).ToString))
         End Try
 
         ' Rows are sent only after every pasted row has been parsed, so a parse error inserts

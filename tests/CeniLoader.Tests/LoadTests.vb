@@ -45,6 +45,19 @@ Public Class LoadTests
         Raise(f, "Button1_Click", EventArgs.Empty)
         Assert.Equal("Success: Loaded 1 record into table " & Environment.NewLine & "ui_results_db.TESTER_tbl", f.txtEntry5.Text)
         Assert.Equal({"delta|new"}, Rows("TESTER_tbl"))
+
+        f.txtEntry4.Text = "name" & vbCrLf
+        Raise(f, "Button1_Click", EventArgs.Empty)
+        Assert.Equal("Success: Loaded 0 record into table " & Environment.NewLine & "ui_results_db.TESTER_tbl", f.txtEntry5.Text)
+        Assert.Empty(Rows("TESTER_tbl"))
+    End Sub
+
+    <Fact>
+    Public Sub AFailedLoadShowsItsCause()
+        Dim f = NewForm(Pwd)
+        f.txtEntry4.Text = "a" & vbTab & "b" & vbCrLf & "1" & vbTab & "x" & vbCrLf & "2" & vbCrLf
+        Raise(f, "Button1_Click", EventArgs.Empty)
+        Assert.EndsWith(Environment.NewLine & "Err: nColumns not same as header in row 3 ", f.txtEntry5.Text)
     End Sub
 
     <Fact>
@@ -72,11 +85,18 @@ Public Class LoadTests
     <Fact>
     Public Sub AppendAddsRowsAndABadRowAddsNone()
         Dim loader As New DataLoader()
-        Assert.Equal(1, loader.create_fill_table(Server, Db, User, Pwd, "TESTER_app", "a" & vbTab & "b" & vbCrLf & "1" & vbTab & "x" & vbCrLf))
-        Assert.Equal(1, loader.append_fill_table(Server, Db, User, Pwd, "TESTER_app", "a" & vbTab & "b" & vbCrLf & "2" & vbTab & "y" & vbCrLf))
-        Dim bad = Assert.Throws(Of Exception)(Function() loader.append_fill_table(Server, Db, User, Pwd, "TESTER_app", "a" & vbTab & "b" & vbCrLf & "3" & vbCrLf))
-        Assert.StartsWith("Err: Excel type wrong around Cell [2,", bad.Message)
-        Assert.Equal({"1|x", "2|y"}, Rows("TESTER_app"))
+        Assert.Equal(1, loader.create_fill_table(Server, Db, User, Pwd, "tester_app", "a" & vbTab & "b" & vbCrLf & "2024-01-05" & vbTab & "x" & vbCrLf))
+        Assert.Equal(1, loader.append_fill_table(Server, Db, User, Pwd, "tester_app", "a" & vbTab & "b" & vbCrLf & "2024-01-06" & vbTab & "y" & vbCrLf))
+        ' Form1's own upload_recs reports bad rows as DataLoader's does.
+        Dim conn As TdConnection = Nothing, cmd As TdCommand = Nothing
+        loader.db_open_source(conn, cmd, Server, Db, User, Pwd, 60)
+        For Each upload As Action(Of String) In {Sub(p) loader.append_fill_table(Server, Db, User, Pwd, "tester_app", p),
+                                                  Sub(p) Call New Form1().upload_recs(cmd, "tester_app", loader.get_input_cenis(p), loader.myspec)}
+            Assert.Equal("Err: nColumns not same as header in row 2 ", Assert.Throws(Of Exception)(Sub() upload("a" & vbTab & "b" & vbCrLf & "3" & vbCrLf)).Message)
+            Assert.Equal("Err: Excel type wrong around Cell [2,1] ", Assert.Throws(Of Exception)(Sub() upload("a" & vbTab & "b" & vbCrLf & "2024-02-30" & vbTab & "z" & vbCrLf)).Message)
+        Next
+        conn.Close()
+        Assert.Equal({"2024-01-05|x", "2024-01-06|y"}, Rows("tester_app"))
     End Sub
 
     <Fact>
