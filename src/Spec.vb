@@ -21,8 +21,9 @@ Public Structure Spec
             Dim hasvalue As Boolean = False, allwhole As Boolean = True, allnumber As Boolean = True, alldate As Boolean = True
             For irow As Integer = 1 To lines.Length - If(lastrowisblank, 2, 1)
                 ' A row with another number of cells is left to upload_recs, which reports it.
-                If lines(irow).Split(vbTab).Length <> ncolumns Then Continue For
-                Dim cell As String = lines(irow).Split(vbTab)(i)
+                Dim cells As String() = lines(irow).Split(vbTab)
+                If cells.Length <> ncolumns Then Continue For
+                Dim cell As String = cells(i)
                 Dim whole As Long
                 Dim number As Decimal
                 If cell = "" Then Continue For
