@@ -8,7 +8,7 @@ Public Structure Spec
     Dim ncolumns As Integer
     Dim firstrowisheader As Boolean
     Dim lastrowisblank As Boolean
-    Dim col() As Simple2
+    Dim col() As ColumnSpec
 
     Sub New(lines As String())
         Dim header As String() = lines(0).Split(vbTab)
@@ -55,7 +55,7 @@ Public Structure Spec
     End Sub
 End Structure
 
-Public Structure Simple2
+Public Structure ColumnSpec
     Dim name As String
     Dim type As TdType
     Dim ismoney As Boolean
