@@ -65,7 +65,7 @@ Public Class DataLoader
     Public Function append_fill_table(data_source As String, database As String, uid As String, pwd As String, table_name As String, input_file As String) As Integer
         Dim connEDW As TdConnection = Nothing
         Dim cmdEDW As TdCommand = Nothing
-        Dim ecnis() As String = New String() {}
+        Dim cenis() As String = New String() {}
         Dim nselected As Integer = -1
         Dim sql_cmd_timeout As Integer = 2 * 60
 
@@ -76,8 +76,8 @@ Public Class DataLoader
 
             db_open_source(connEDW, cmdEDW, data_source, database, uid, pwd, sql_cmd_timeout)
 
-            ecnis = Me.get_input_cenis(input_file)
-            upload_recs(cmdEDW, table_name, ecnis, Me.myspec)
+            cenis = Me.get_input_cenis(input_file)
+            upload_recs(cmdEDW, table_name, cenis, Me.myspec)
 
         Finally
             If Not connEDW Is Nothing Then
@@ -90,7 +90,7 @@ Public Class DataLoader
 
         ' The result counts data rows only. For example, 12 split lines with a header and a
         ' trailing blank give 10.
-        nselected = ecnis.Length
+        nselected = cenis.Length
         If myspec.firstrowisheader = True Then
             nselected = nselected - 1
         End If
@@ -108,7 +108,7 @@ Public Class DataLoader
     Public Function create_fill_table(data_source As String, database As String, uid As String, pwd As String, table_name As String, input_file As String) As Integer
         Dim connEDW As TdConnection = Nothing
         Dim cmdEDW As TdCommand = Nothing
-        Dim ecnis() As String = New String() {}
+        Dim cenis() As String = New String() {}
         Dim rows_dropped As Integer = 0
         Dim sql_cmd_timeout As Integer = 2 * 60
 
@@ -125,13 +125,13 @@ Public Class DataLoader
                 drop_table(cmdEDW, table_name, rows_dropped)
             Catch ex As Exception
             End Try
-            ecnis = Me.get_input_cenis(input_file)
+            cenis = Me.get_input_cenis(input_file)
             ' In create mode the column names and types come from the input itself.
             ' append_fill_table instead uses the myspec already assigned, which must match the
             ' existing table.
-            myspec = New Spec(ecnis)
+            myspec = New Spec(cenis)
             Me.create_table(cmdEDW, table_name, myspec)
-            upload_recs(cmdEDW, table_name, ecnis, myspec)
+            upload_recs(cmdEDW, table_name, cenis, myspec)
         Catch ex2 As Exception
             ' -1 tells a failure from input with no data rows, and last_error keeps its cause.
             last_error = ex2.Message
@@ -147,7 +147,7 @@ Public Class DataLoader
         End Try
         ' The result counts data rows only. For example, 12 split lines with a header and a
         ' trailing blank give 10.
-        nselected = ecnis.Length
+        nselected = cenis.Length
         If myspec.firstrowisheader = True Then
             nselected = nselected - 1
         End If

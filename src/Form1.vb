@@ -388,12 +388,12 @@ Public Class Form1
         Try
             ' A missing file or one with fewer than five fields throws and lands in the Catch, but
             ' any fields assigned before the short index keep their values.
-            Dim datta() As String = File.ReadAllText(".\Data.txt").Split("|")
-            txtEntry1.Text = datta(0)
-            txtEntry3.Text = datta(1)
-            data_source = datta(2)
-            database = datta(3)
-            uid = datta(4)
+            Dim fields() As String = File.ReadAllText(".\Data.txt").Split("|")
+            txtEntry1.Text = fields(0)
+            txtEntry3.Text = fields(1)
+            data_source = fields(2)
+            database = fields(3)
+            uid = fields(4)
             ' This overwrites the first field with the saved uid, so the box shows the user ID.
             txtEntry1.Text = uid
         Catch ex As Exception
