@@ -8,7 +8,6 @@ Imports Teradata.Client.Bulk
 Imports System.Runtime.InteropServices
 
 Public Class DataLoader
-    Inherits Object
 
     Public Shared ReadOnly Null As TdDate
 
@@ -69,9 +68,6 @@ Public Class DataLoader
         Dim nselected As Integer = -1
         Dim sql_cmd_timeout As Integer = 2 * 60
 
-        Dim ceni_in() As CENI_data = New CENI_data() {}
-        Dim v As String = table_name & "_v"
-
         Try
 
             db_open_source(connEDW, cmdEDW, data_source, database, uid, pwd, sql_cmd_timeout)
@@ -112,8 +108,6 @@ Public Class DataLoader
         Dim rows_dropped As Integer = 0
         Dim sql_cmd_timeout As Integer = 2 * 60
 
-        Dim ceni_in() As CENI_data = New CENI_data() {}
-        Dim v As String = table_name & "_v"
         Dim nselected As Integer = -1
         Try
 
@@ -208,8 +202,6 @@ Public Class DataLoader
     End Sub
 
     Function get_input_cenis(input_file As String) As String()
-        Dim ceni() As String = New String() {}
-
         ' StringSplitOptions.None keeps empty entries, so text ending in a line break yields a
         ' trailing empty element. The lastrowisblank flag and the row count depend on that slot
         ' being there.
@@ -238,7 +230,6 @@ Public Class DataLoader
         Dim insCmd As TdCommand = Nothing
         Dim param As TdParameter = Nothing
 
-        Dim x As String = myspec.col(0).name
         cmdEDW.CommandText = "select "
 
         For icol As Integer = 0 To ncolumns - 1
@@ -450,8 +441,7 @@ Public Class DataLoader
     Friend Shared Function removeDollarSign(ceni As String) As String
 
         ' Spaces are removed as well as "$" and ",".
-        Dim col_value As String = ceni.Replace("$", "").Replace(" ", "").Replace(",", "")
-        Return col_value
+        Return ceni.Replace("$", "").Replace(" ", "").Replace(",", "")
 
     End Function
 

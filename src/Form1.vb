@@ -123,7 +123,7 @@ Public Class Form1
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles btnPressed.Click
 
         uid = txtEntry1.Text
-        pwd_candidate = txtEntry2.Text.ToString
+        pwd_candidate = txtEntry2.Text
 
         ' A failed load sets this counter to -1, after which every click exits here, so the user
         ' has to restart the program to try again.
@@ -142,12 +142,10 @@ Public Class Form1
         End If
 
         sw2.start()
-        input_file = txtEntry4.Text.ToString
+        input_file = txtEntry4.Text
         ' The target table name joins the user ID box and the table box, e.g. "u1" and "tbl" give
         ' "u1_tbl".
         Dim tar_tb = txtEntry1.Text + "_" + txtEntry3.Text
-        Dim more_info() As String = {}
-        Dim tgt_tb_v = tar_tb + "_" + "v"
         Dim ok As Integer = 0
 
         ' A result of -1 means failure, with its cause in Loader.last_error; any other result is the
@@ -182,7 +180,7 @@ Public Class Form1
         ' The whole file is split only on commas, so line breaks stay inside items, and an empty
         ' file yields one empty string.
         input_cenis_array = input_cenis.Split(",")
-        Dim trash = sw1.dsp_time("load input CENIs")
+        sw1.dsp_time("load input CENIs")
         Return input_cenis_array
     End Function
 
@@ -218,10 +216,8 @@ Public Class Form1
         cmdEDW.CommandTimeout = sql_cmd_timeout
     End Sub
     Private Function removeDollarSign(ceni As String) As String
-        Dim ceni1 As String = ""
         ' For example "$1, 234.50" becomes "1234.50".
-        ceni1 = ceni.Replace("$", "").Replace(" ", "").Replace(",", "")
-        Return ceni1
+        Return ceni.Replace("$", "").Replace(" ", "").Replace(",", "")
     End Function
     Public Sub upload_recs(ByRef cmdEDW As TdCommand, ByVal table_name As String, ByVal CENIs() As String, myspec As Spec)
 
@@ -233,7 +229,6 @@ Public Class Form1
         Dim row As DataRow = Nothing
         Dim cmdInsert As TdCommand = Nothing
         Dim outparam As TdParameter = Nothing
-        Dim a As String = myspec.col(0).name
 
         'populate data table with data
         cmdEDW.CommandText = "select "
@@ -354,8 +349,8 @@ Public Class Form1
                             End If
                         ElseIf (typ = TdType.VarChar) Then
                             ' An empty string leaves the column null rather than storing "".
-                            If (CStr(xls_cel_val) <> "") Then
-                                row(nm) = CStr(xls_cel_val)
+                            If (xls_cel_val <> "") Then
+                                row(nm) = xls_cel_val
                             End If
                         End If
                     Next
